@@ -26,7 +26,6 @@ Public Class mFrmRptPrint
 
     Private Sub mFrmRptPrint_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.Text = gstrPGMID & " " & gHeaderTitle.Trim
-        If gintPrintType <> 1 Then Me.Opacity = 0
 
         '帳票は取得後のデータで作る
         gobjCommDB.psbPrintSEQ_Up()
@@ -43,10 +42,8 @@ Public Class mFrmRptPrint
                 mstrOutFile = gobjCommDB.mstrCSV_Write_File_Name
                 subPDF_Write(mrpt.Document, mstrOutFile)
         End Select
-    End Sub
-
-    Private Sub mFrmRptPrint_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
-        If gintPrintType <> 1 Then Me.Close()
+        '印刷・ＰＤＦは書いたら閉じる
+        If gintPrintType <> 1 Then Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub mFrmRptPrint_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown

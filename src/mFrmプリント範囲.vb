@@ -304,6 +304,8 @@ Public Class mFrmプリント範囲
                 If intNo >= 5 And intNo <= 8 AndAlso TypeOf Me.ActiveControl Is NnsTextBox.NnsTextBox Then FncTxt_Chk(Me.ActiveControl)
                 RaiseEvent Frmプリント範囲_Out(intNo)
         End Select
+        '閉じたダイアログからこの画面へ戻す
+        If Me.Visible Then Me.Activate()
     End Sub
 
     Private Sub sub担当者_Set()
@@ -323,7 +325,7 @@ Public Class mFrmプリント範囲
         Dim strTo As String = mtxtTo(intI).Text.Replace("/", "").Trim
         Dim strVal As String = If(txt Is mtxtFrom(intI), strFrom, strTo)
 
-        If FncFree(intI) Then Return True
+        If FncFree(intI) Or gudt項目Data(intI).mintFlag = 0 Then Return True
         If strVal.Length = 0 OrElse Not strVal.All(AddressOf Char.IsDigit) Then Return False
         Select Case FncKind(intI)
             Case M_NENGETU

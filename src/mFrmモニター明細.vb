@@ -84,7 +84,12 @@ Namespace Frmモニター明細
             mintBUMON_Free_MAX = 0
         End Sub
 
-        Private Sub mFrmモニター明細_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
+        '表示のたびに取得して閉じる（Shown は最初の表示だけなので使わない）
+        Private Sub mFrmモニター明細_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+            If Me.Visible Then Me.BeginInvoke(New MethodInvoker(AddressOf subShow_Get))
+        End Sub
+
+        Private Sub subShow_Get()
             mpbr.Visible = gblnFrmDisp
             mlblMsg.Visible = gblnFrmDisp
             Me.Refresh()

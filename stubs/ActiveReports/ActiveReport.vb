@@ -396,7 +396,7 @@ Namespace DataDynamics.ActiveReports.Document
             Dim strFile As String = IO.Path.Combine(strDir, If(strPrinter = "", "default", strPrinter) & ".txt")
             IO.Directory.CreateDirectory(strDir)
             For Each pg As Page In Pages
-                IO.File.AppendAllText(strFile, String.Join(vbLf, pg.Lines) & vbLf & vbFormFeed, System.Text.Encoding.UTF8)
+                IO.File.AppendAllText(strFile, String.Join(vbLf, pg.Lines) & vbLf & vbFormFeed, New System.Text.UTF8Encoding(False))
             Next
             Return strFile
         End Function
