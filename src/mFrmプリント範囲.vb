@@ -304,8 +304,11 @@ Public Class mFrmプリント範囲
                 If intNo >= 5 And intNo <= 8 AndAlso TypeOf Me.ActiveControl Is NnsTextBox.NnsTextBox Then FncTxt_Chk(Me.ActiveControl)
                 RaiseEvent Frmプリント範囲_Out(intNo)
         End Select
-        '閉じたダイアログからこの画面へ戻す
-        If Me.Visible Then Me.Activate()
+        '閉じたダイアログからこの画面の入力へ戻す
+        If Me.Visible Then
+            Me.Activate()
+            If Me.ActiveControl IsNot Nothing Then Me.ActiveControl.Focus()
+        End If
     End Sub
 
     Private Sub sub担当者_Set()

@@ -94,7 +94,7 @@ Namespace Frmモニター明細
             mlblMsg.Visible = gblnFrmDisp
             Me.Refresh()
             subデータ取得()
-            Me.Close()
+            Me.DialogResult = DialogResult.OK
         End Sub
 
         '*************************************
