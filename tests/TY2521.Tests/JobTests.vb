@@ -123,7 +123,7 @@ Public Class JobTests
                     rbn(intI).Checked = True
                     SaveAs(frm, TempFile(".csv"))
                     frm.subFkey_Exec(8)
-                    Assert.Equal(decWant(intI), Row(1, 10)("URKEI1"))
+                    Assert.Equal(decWant(intI), CDec(Row(1, 10)("URKEI1")))
                 Next
             End Sub)
     End Sub
