@@ -7,27 +7,26 @@ Public Class clsMaster
     Public mcnnMate As NpgsqlConnection
     Public mobjcommDB As clsCommDB
 
-    ''' <summary>
-    ''' 1列目の値を返す。行が無ければ Nothing。
-    ''' </summary>
+    ''' <summary>パラメータ @p0, @p1 … に値を入れたコマンド</summary>
+    Private Function FncCommand(ByVal strSQL As String, ByVal objPara() As Object) As NpgsqlCommand
+        Dim cmd As New NpgsqlCommand(strSQL, mcnnMate)
+        For intI As Integer = 0 To objPara.Length - 1
+            cmd.Parameters.AddWithValue("p" & intI, objPara(intI))
+        Next
+        Return cmd
+    End Function
+
+    ''' <summary>1列目の値を返す。行が無ければ Nothing。</summary>
     Protected Function FncScalar(ByVal strSQL As String, ByVal ParamArray objPara() As Object) As Object
-        Using cmd As New NpgsqlCommand(strSQL, mcnnMate)
-            For intI As Integer = 0 To objPara.Length - 1
-                cmd.Parameters.AddWithValue("p" & intI, objPara(intI))
-            Next
+        Using cmd As NpgsqlCommand = FncCommand(strSQL, objPara)
             Return cmd.ExecuteScalar()
         End Using
     End Function
 
     Protected Function FncTable(ByVal strSQL As String, ByVal ParamArray objPara() As Object) As DataTable
         Dim dtb As New DataTable
-        Using cmd As New NpgsqlCommand(strSQL, mcnnMate)
-            For intI As Integer = 0 To objPara.Length - 1
-                cmd.Parameters.AddWithValue("p" & intI, objPara(intI))
-            Next
-            Using da As New NpgsqlDataAdapter(cmd)
-                da.Fill(dtb)
-            End Using
+        Using da As New NpgsqlDataAdapter(FncCommand(strSQL, objPara))
+            da.Fill(dtb)
         End Using
         Return dtb
     End Function

@@ -10,8 +10,6 @@ Public Class mFrmRptPrint
 
     Public Viewer1 As New DataDynamics.ActiveReports.Viewer.Viewer
     Public mrpt As RptTY2521_Out
-    ''' <summary>印刷・ＰＤＦで書いたファイル</summary>
-    Public mstrOutFile As String = ""
 
     Private Const M_FONT_FILE As String = "/usr/share/fonts/opentype/ipafont-gothic/ipag.ttf"
 
@@ -37,10 +35,9 @@ Public Class mFrmRptPrint
                 Viewer1.Document = mrpt.Document
             Case 2
                 Dim strPrinter As String = If(gstrPrinterNm, "").Trim
-                mstrOutFile = mrpt.Document.Print(If(strPrinter <> "", strPrinter, gstrIniプリンター))
+                mrpt.Document.Print(If(strPrinter <> "", strPrinter, gstrIniプリンター))
             Case 3
-                mstrOutFile = gobjCommDB.mstrCSV_Write_File_Name
-                subPDF_Write(mrpt.Document, mstrOutFile)
+                subPDF_Write(mrpt.Document, gobjCommDB.mstrCSV_Write_File_Name)
         End Select
         '印刷・ＰＤＦは書いたら閉じる
         If gintPrintType <> 1 Then Me.DialogResult = DialogResult.OK

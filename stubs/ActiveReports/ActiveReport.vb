@@ -389,16 +389,15 @@ Namespace DataDynamics.ActiveReports.Document
 
         ''' <summary>
         ''' STAND-IN printer: no printer is reached. The pages are appended, as text, to
-        ''' TY2521_printer/&lt;printer&gt;.txt under the system's temporary folder; the file's path is returned.
+        ''' TY2521_printer/&lt;printer&gt;.txt under the system's temporary folder.
         ''' </summary>
-        Public Function Print(ByVal strPrinter As String) As String
+        Public Sub Print(ByVal strPrinter As String)
             Dim strDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "TY2521_printer")
             Dim strFile As String = IO.Path.Combine(strDir, If(strPrinter = "", "default", strPrinter) & ".txt")
             IO.Directory.CreateDirectory(strDir)
             For Each pg As Page In Pages
                 IO.File.AppendAllText(strFile, String.Join(vbLf, pg.Lines) & vbLf & vbFormFeed, New System.Text.UTF8Encoding(False))
             Next
-            Return strFile
-        End Function
+        End Sub
     End Class
 End Namespace
