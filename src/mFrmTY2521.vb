@@ -909,7 +909,7 @@ Public Class mFrmTY2521
                     .txt店舗From.Focus()
                     .txt店舗From.SelectAll()
                 Else
-                    .txt年月日From.Focus()
+                    .txt日付From.Focus()
                     .txt日付From.SelectAll()
                 End If
             Else

@@ -232,6 +232,9 @@ Public Class JobTests
                 SaveAs(frm, TempFile(".csv"))
                 frm.subFkey_Exec(8)
                 Assert.Equal({2, 2, 99999, 99999}, gdtbMain.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("TENPO"))))
+                ' F3 without a store box to type in puts the focus on the date.
+                frm.subFkey_Exec(3)
+                Assert.Same(frm.txt日付From, frm.ActiveControl)
             End Sub)
     End Sub
 
