@@ -1721,14 +1721,14 @@ Public Class mFrmTY2521
             ' sale.
             decMAX = 0
             intMAX = 0
-            ' The comparison is strictly greater and starts from 0, so only a positive part can be
-            ' chosen. On a tie the lowest tender number wins.
+            ' The parts are compared by size, so a return slip's negative parts are chosen as well.
+            ' On a tie the lowest tender number wins.
             For intI = 1 To 10
 
                 '最大収集
-                If gdecURKEI(intI) > decMAX Then
+                If Math.Abs(gdecURKEI(intI)) > decMAX Then
                     intMAX = intI
-                    decMAX = gdecURKEI(intI)
+                    decMAX = Math.Abs(gdecURKEI(intI))
                 End If
 
                 decTotal = decTotal + gdecURKEI(intI)
