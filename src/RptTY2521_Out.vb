@@ -610,10 +610,10 @@ Public Class RptTY2521_Out
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             ' Any "*" in the item name is removed before it is printed.
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt店舗From, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt店舗From.Text
                             ' A To range is shown only for the store-total run, 99999.
                             If gintIni処理店舗 = 99999 Then
-                                myDrow("TO") = CType(gFrmプリント範囲.txt店舗To, System.Windows.Forms.TextBox).Text
+                                myDrow("TO") = gFrmプリント範囲.txt店舗To.Text
                                 myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             End If
                             dtbTitle.Rows.Add(myDrow)
@@ -640,8 +640,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt年月From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt年月To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt年月From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt年月To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
 
@@ -653,12 +653,12 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt日付From, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt日付From.Text
                             ' The date To value is taken only when its text box is visible on the
                             ' form, and TOFLAG is then forced to 1 rather than taken from
                             ' mintToTxtFlag.
-                            If CType(gFrmプリント範囲.txt日付To, System.Windows.Forms.TextBox).Visible Then
-                                myDrow("TO") = CType(gFrmプリント範囲.txt日付To, System.Windows.Forms.TextBox).Text
+                            If gFrmプリント範囲.txt日付To.Visible Then
+                                myDrow("TO") = gFrmプリント範囲.txt日付To.Text
                                 myDrow("TOFLAG") = M_SET_DATA
                             End If
                             dtbTitle.Rows.Add(myDrow)
@@ -669,8 +669,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt大分類From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt大分類To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt大分類From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt大分類To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -680,8 +680,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt分類From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt分類To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt分類From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt分類To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -691,8 +691,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt部門From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt部門To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt部門From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt部門To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -714,8 +714,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt仕入先From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt仕入先To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt仕入先From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt仕入先To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -737,8 +737,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txtメーカーFrom, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txtメーカーTo, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txtメーカーFrom.Text
+                            myDrow("TO") = gFrmプリント範囲.txtメーカーTo.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -760,8 +760,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt商品From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt商品To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt商品From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt商品To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -771,8 +771,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt得意先From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt得意先To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt得意先From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt得意先To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -782,8 +782,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt担当者From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt担当者To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt担当者From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt担当者To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -793,8 +793,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txtクラスFrom, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txtクラスTo, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txtクラスFrom.Text
+                            myDrow("TO") = gFrmプリント範囲.txtクラスTo.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -804,8 +804,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt委託From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt委託To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt委託From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt委託To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -815,8 +815,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txtレポートFrom, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txtレポートTo, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txtレポートFrom.Text
+                            myDrow("TO") = gFrmプリント範囲.txtレポートTo.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -826,8 +826,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txtレジFrom, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txtレジTo, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txtレジFrom.Text
+                            myDrow("TO") = gFrmプリント範囲.txtレジTo.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -837,8 +837,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt品番From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt品番to, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt品番From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt品番to.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -848,8 +848,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txtカラーFrom, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txtカラーTo, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txtカラーFrom.Text
+                            myDrow("TO") = gFrmプリント範囲.txtカラーTo.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -859,8 +859,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txtサイズFrom, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txtサイズTo, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txtサイズFrom.Text
+                            myDrow("TO") = gFrmプリント範囲.txtサイズTo.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -870,8 +870,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt季節From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt季節To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt季節From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt季節To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -893,8 +893,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt年月日From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt年月日To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt年月日From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt年月日To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -904,8 +904,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt年月日２From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt年月日２To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt年月日２From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt年月日２To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -915,8 +915,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt年月日３From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt年月日３To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt年月日３From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt年月日３To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
@@ -926,8 +926,8 @@ Public Class RptTY2521_Out
                             myDrow = dtbTitle.NewRow
                             myDrow("POSY") = .gudt項目Data(intI).mintPosY
                             myDrow("NAME") = Replace(.gudt項目Data(intI).mstrName, "*", "")
-                            myDrow("FROM") = CType(gFrmプリント範囲.txt年月日４From, System.Windows.Forms.TextBox).Text
-                            myDrow("TO") = CType(gFrmプリント範囲.txt年月日４To, System.Windows.Forms.TextBox).Text
+                            myDrow("FROM") = gFrmプリント範囲.txt年月日４From.Text
+                            myDrow("TO") = gFrmプリント範囲.txt年月日４To.Text
                             myDrow("TOFLAG") = .gudt項目Data(intI).mintToTxtFlag
                             dtbTitle.Rows.Add(myDrow)
                         End If
