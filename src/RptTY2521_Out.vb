@@ -16,7 +16,7 @@ Public Class RptTY2521_Out
     ''' <summary>
     ''' Detail row counter used only for alternate shading.
     ''' </summary>
-    Private i As Integer = 1
+    Private mintDetailCnt As Integer = 1
     ''' <summary>
     ''' The row count is read once, when the report object is built, so gdtbMain must be filled
     ''' before New is called; rows added afterwards are never fetched, and an empty table gives a
@@ -296,7 +296,7 @@ Public Class RptTY2521_Out
             .Add("URKEI10")
         End With
         ' Starting at 0 makes the first detail row WhiteSmoke.
-        i = 0
+        mintDetailCnt = 0
         Fields.Item("PGMID").Value = gstrPGMID
         Fields.Item("VER").Value = gstrVER
         ' At least one digit and no separators are printed, so 0 shows as "0" and 1234 as "1234".
@@ -326,7 +326,7 @@ Public Class RptTY2521_Out
     ''' <summary>
     ''' The engine calls this once per record. mintI is the cursor into gdtbMain.
     ''' </summary>
-    Private Sub RptTY2521_Out2_FetchData(ByVal sender As Object, ByVal eArgs As FetchEventArgs) Handles MyBase.FetchData
+    Private Sub RptTY2521_Out_FetchData(ByVal sender As Object, ByVal eArgs As FetchEventArgs) Handles MyBase.FetchData
 
         ' EOF is set once mintI passes the last index. With an empty table this happens on the
         ' first call.
@@ -386,12 +386,12 @@ Public Class RptTY2521_Out
         End With
         ' Even counts give WhiteSmoke and odd counts give White, so counts 0, 1 and 2 give
         ' WhiteSmoke, White and WhiteSmoke.
-        If i Mod 2 = 0 Then
+        If mintDetailCnt Mod 2 = 0 Then
             Detail.BackColor = System.Drawing.Color.WhiteSmoke
         Else
             Detail.BackColor = System.Drawing.Color.White
         End If
-        i = i + 1
+        mintDetailCnt = mintDetailCnt + 1
 
 
     End Sub
@@ -399,7 +399,7 @@ Public Class RptTY2521_Out
     Private Sub GrpFTENPO_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles GrpFTENPO.Format
         ' The counter is reset at each store footer, so shading restarts with WhiteSmoke for every
         ' store.
-        i = 0
+        mintDetailCnt = 0
     End Sub
 
 
@@ -945,11 +945,10 @@ Public Class RptTY2521_Out
     Private Sub Sub検索条件設定(ByVal dtbTitle As DataTable, ByVal intmax As Integer)
         Dim intI As Integer
         Dim myDrow As DataRow
-        Dim intZ As Integer = 0
 
         ' intmax is the last row index, Rows.Count - 1. At -1 the loop does not run. Only indexes
         ' 0 to 9 have a slot, so rows past the tenth are read but not shown.
-        For intI = intZ To intmax
+        For intI = 0 To intmax
             ' Rows are read in table order, which the caller has already arranged by POSY.
             myDrow = dtbTitle.Rows(intI)
             Select Case intI
