@@ -1031,7 +1031,6 @@ Public Class mFrmTY2521
     '*************************************
     Private Sub subＣＳＶ書出処理()
 
-        Dim strFileName As String
         Dim intStatus As Integer
 
         ' Asks for the target file, then writes a heading, a title row and one line per gdtbMain
@@ -1059,7 +1058,6 @@ Public Class mFrmTY2521
         gobjCommDB.pfcCSV_Write_Main()
 
         '結果の受取
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
         ' 0 is success. 1, 2 and anything else only show messages 21, 22 or 20, and nothing is
@@ -1179,26 +1177,7 @@ Public Class mFrmTY2521
     End Function
 
     Private Function fncCSV_Write_Item() As Boolean
-        Dim intMcount As Integer
-
-        Dim objSebData_Data As Object()
-        Dim objDetail_Data As Object()
-        Dim objHead_Data As Object()
-        Dim objFoot_Data As Object()
-
-
-        ReDim objHead_Data(0)
-
-        ReDim objDetail_Data(0)
-        ReDim objFoot_Data(3)
-        ReDim objSebData_Data(0)
-
-
-        Dim objTitle_Data(0) As Object
-
-
         Dim cnt As Integer
-        intMcount = gdtbMain.Columns.Count
         cnt = 0
 
         With gFrmプリント範囲
@@ -2220,7 +2199,6 @@ Public Class mFrmTY2521
     '*************************************
     Private Function subPDFFile_Out() As Integer
 
-        Dim strFileName As String
         Dim intStatus As Integer
 
 
@@ -2235,7 +2213,6 @@ Public Class mFrmTY2521
         gobjCommDB.pfcCSV_Write_Main()
 
         '結果の受取
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
 
@@ -2504,7 +2481,7 @@ Public Class mFrmTY2521
             .CntFP.cntsubFP_Disp(5)
             .CntFP.Refresh()
 
-            mdecRec_Cnt = CType(gdtbMain.Rows.Count, Decimal)
+            mdecRec_Cnt = gdtbMain.Rows.Count
 
             ' With no rows there is nothing to show or write, so every output in gFrmプリント範囲_Out
             ' stops here.
